@@ -51,7 +51,7 @@ Partial Class setup_setupcomplete
         ExportKeysButton.CssClass = "stLink2_Disabled"
 
         StartButton.Enabled = True
-        StartButton.Attributes("OnClick") = ""
+        StartButton.Attributes.Remove("OnClick")
         StartButton.OnClientClick = "StartButtonClicked(); return false;"
         StartButton.CssClass = "stLink2"
 
