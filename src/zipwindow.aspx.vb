@@ -1,3 +1,5 @@
+' The plain form of the setup wizard's window that asks for the zip password, a page of the larger
+' program that this code does not hold.
 Partial Class setup_zipwindow
     Inherits System.Web.UI.Page
     Implements System.Web.SessionState.IRequiresSessionState

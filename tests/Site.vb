@@ -7,15 +7,15 @@ Public Class Site
 
     Public Shared ReadOnly RepoRoot As String = Path.GetFullPath(Path.Combine(AppContext.BaseDirectory, "../../../.."))
     Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "site-" & Guid.NewGuid().ToString("N"))
-    Public ReadOnly BaseUrl As String
     Public ReadOnly Client As HttpClient
     Private ReadOnly server As Process
 
     ''' <summary>
-    ''' settings replace, add or (with Nothing) remove web.config appSettings; registryPath, when given, is Mono's
-    ''' registry for the site's process (MONO_REGISTRY_PATH).
+    ''' settings replace, add or (with Nothing) remove web.config appSettings; insert, when given, fills
+    ''' the database before the start; registryPath, when given, is Mono's registry for the site's
+    ''' process (MONO_REGISTRY_PATH).
     ''' </summary>
-    Public Sub New(settings As Dictionary(Of String, String), Optional secret3 As String = "", Optional secret4 As String = "", Optional registryPath As String = Nothing)
+    Public Sub New(settings As Dictionary(Of String, String), Optional insert As String = Nothing, Optional registryPath As String = Nothing)
         CopyFolder(Path.Combine(RepoRoot, "src"), Folder)
         Dim config = XDocument.Load(WebConfig)
         Dim appSettings = config.Root.Element("appSettings")
@@ -24,15 +24,14 @@ Public Class Site
             If setting.Value IsNot Nothing Then appSettings.Add(New XElement("add", New XAttribute("key", setting.Key), New XAttribute("value", setting.Value)))
         Next
         config.Save(WebConfig)
-        Dim database = Path.Combine(Folder, "App_Data", "Setup.db")
-        Run("sqlite3", "-cmd", ".read " & Path.Combine(Folder, "App_Data", "SystemSettings.sql"), database,
-            String.Format("INSERT INTO SystemSettings VALUES ('{0}', '{1}')", secret3, secret4))
+        If insert IsNot Nothing Then
+            Run("sqlite3", "-cmd", ".read " & Path.Combine(Folder, "App_Data", "SystemSettings.sql"), Path.Combine(Folder, "App_Data", "Setup.db"), insert)
+        End If
 
         Dim listener As New Sockets.TcpListener(IPAddress.Loopback, 0)
         listener.Start()
         Dim port = CType(listener.LocalEndpoint, IPEndPoint).Port
         listener.Stop()
-        BaseUrl = "http://127.0.0.1:" & port
         Dim start As New ProcessStartInfo(Path.Combine(RepoRoot, "start"))
         start.ArgumentList.Add(port.ToString())
         start.ArgumentList.Add(Folder)
@@ -41,7 +40,7 @@ Public Class Site
         server = Process.Start(start)
 
         Client = New HttpClient(New HttpClientHandler() With {.AllowAutoRedirect = False, .CookieContainer = New CookieContainer()})
-        Client.BaseAddress = New Uri(BaseUrl)
+        Client.BaseAddress = New Uri("http://127.0.0.1:" & port)
         Dim deadline = DateTime.Now.AddSeconds(60)
         Do
             Threading.Thread.Sleep(500)
