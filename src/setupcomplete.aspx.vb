@@ -89,7 +89,8 @@ Partial Class setup_setupcomplete
         Using zip As ZipFile = New ZipFile()
             zip.Password = Session("ZipProtection")
             If HttpContext.Current.Session("FIPSMode") = True Then
-                'leave off for FIPS
+                'the library's AES comes from Aes.Create, which FIPS allows
+                zip.Encryption = EncryptionAlgorithm.WinZipAes256
             Else
                 zip.Encryption = EncryptionAlgorithm.WinZipAes256
             End If
@@ -97,7 +98,7 @@ Partial Class setup_setupcomplete
             zip.Save(Response.OutputStream)
         End Using
 
-        Response.Close()
+        Response.Flush()
 
         If File.Exists(sData & "upload\passwordstate_keys.txt") Then File.Delete(sData & "upload\passwordstate_keys.txt")
 
@@ -108,8 +109,8 @@ Partial Class setup_setupcomplete
 
     Public Shared Sub GetSplitKeys()
         Dim connection As OleDbConnection
-        Dim command As OleDbCommand
-        Dim reader As OleDbDataReader
+        Dim command As OleDbCommand = Nothing
+        Dim reader As OleDbDataReader = Nothing
 
         Dim Secret1 As String = ""
         Dim Secret2 As String = ""
@@ -118,21 +119,24 @@ Partial Class setup_setupcomplete
         Dim sSQL As String = ""
 
         connection = New OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
-        connection.Open()
+        Try
+            connection.Open()
 
-        sSQL = "SELECT Secret3, Secret4 FROM [SystemSettings]"
-        command = New OleDbCommand(sSQL, connection)
-        reader = command.ExecuteReader()
+            sSQL = "SELECT Secret3, Secret4 FROM [SystemSettings]"
+            command = New OleDbCommand(sSQL, connection)
+            reader = command.ExecuteReader()
 
-        If reader.HasRows = True Then
-            While reader.Read()
-                HttpContext.Current.Session("Secret3") = reader("Secret3").ToString
-                HttpContext.Current.Session("Secret4") = reader("Secret4").ToString
-            End While
-        End If
-        reader.Dispose()
-        command.Dispose()
-        connection.Dispose()
+            If reader.HasRows = True Then
+                While reader.Read()
+                    HttpContext.Current.Session("Secret3") = reader("Secret3").ToString
+                    HttpContext.Current.Session("Secret4") = reader("Secret4").ToString
+                End While
+            End If
+        Finally
+            If reader IsNot Nothing Then reader.Dispose()
+            If command IsNot Nothing Then command.Dispose()
+            connection.Dispose()
+        End Try
 
         Dim webConfig As System.Configuration.Configuration = WebConfigurationManager.OpenWebConfiguration("~")
         Dim appSettings = TryCast(webConfig.GetSection("appSettings"), System.Configuration.AppSettingsSection)
