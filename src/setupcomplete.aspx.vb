@@ -112,10 +112,6 @@ Partial Class setup_setupcomplete
         Dim command As OleDbCommand = Nothing
         Dim reader As OleDbDataReader = Nothing
 
-        Dim Secret1 As String = ""
-        Dim Secret2 As String = ""
-        Dim Secret3 As String = ""
-        Dim Secret4 As String = ""
         Dim sSQL As String = ""
 
         connection = New OleDbConnection("Provider=SQLNCLI11;" & ConfigurationManager.ConnectionStrings("PasswordstateConnectionString").ConnectionString)
@@ -140,8 +136,8 @@ Partial Class setup_setupcomplete
 
         Dim webConfig As System.Configuration.Configuration = WebConfigurationManager.OpenWebConfiguration("~")
         Dim appSettings = TryCast(webConfig.GetSection("appSettings"), System.Configuration.AppSettingsSection)
-        HttpContext.Current.Session("Secret1") = appSettings.Settings("Secret1").Value.ToString()
-        HttpContext.Current.Session("Secret2") = appSettings.Settings("Secret2").Value.ToString
+        HttpContext.Current.Session("Secret1") = appSettings.Settings("Secret1").Value
+        HttpContext.Current.Session("Secret2") = appSettings.Settings("Secret2").Value
     End Sub
 
 End Class
