@@ -88,12 +88,8 @@ Partial Class setup_setupcomplete
 
         Using zip As ZipFile = New ZipFile()
             zip.Password = Session("ZipProtection")
-            If HttpContext.Current.Session("FIPSMode") = True Then
-                'the library's AES comes from Aes.Create, which FIPS allows
-                zip.Encryption = EncryptionAlgorithm.WinZipAes256
-            Else
-                zip.Encryption = EncryptionAlgorithm.WinZipAes256
-            End If
+            'also under FIPS: the library's AES comes from Aes.Create, which FIPS allows
+            zip.Encryption = EncryptionAlgorithm.WinZipAes256
             zip.AddEntry("passwordstate_keys.txt", sZipContent, New System.Text.UTF8Encoding(False))
             zip.Save(Response.OutputStream)
         End Using
